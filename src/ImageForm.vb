@@ -25,11 +25,11 @@ Public Class ImageForm
     Private ZoomW As Double
     Private ZoomH As Double
 
-    Private LogicFitBox As LogicFitBoxControl
+    Private LogicFitBox As New LogicFitBoxControl
 
-    Private WithEvents RotateFormBGW As RotateEstimationBGW
-    Private WithEvents NumPosEstFormBGW As NumPosEstimationBGW
-    Private WithEvents NumEstFormBGW As NumEstimationBGW
+    Private WithEvents RotateFormBGW As New RotateEstimationBGW
+    Private WithEvents NumPosEstFormBGW As New NumPosEstimationBGW
+    Private WithEvents NumEstFormBGW As New NumEstimationBGW
 
     Private LogicFitBoxFlag As Boolean
     Private LogicFitBoxLocationF As PointF
@@ -61,7 +61,7 @@ Public Class ImageForm
     Private RotateBMPTMPGS As Bitmap
     Private AutoRotateResFlag As Boolean
 
-    Private WithEvents NumBox As NumBoxControl
+    Private WithEvents NumBox As New NumBoxControl
 
     Public Event ImageFromSetDebug As System.EventHandler
     Public Event RenewCurrentBMPGS As System.EventHandler
@@ -928,6 +928,8 @@ Public Class ImageForm
     End Sub
 
     Private Sub NumEstFormBGW_EstimationFinish(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles NumEstFormBGW.EstimationFinish
+        ' Error, cancel and missing learning files end here after the dialog's own message.
+        If e Is Nothing OrElse e.Result Is Nothing Then Exit Sub
         _NumEst = CType(e.Result, NumEstimate()(,))
         ' Cells can be focused again only after recognition has finished on the current image.
         FocusCellChenged = False
@@ -952,6 +954,8 @@ Public Class ImageForm
     ''' here, and AutoRotateFlag and the images are left unchanged.
     ''' </summary>
     Private Sub RotateFormBGW_EstimationFinish1(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles RotateFormBGW.EstimationFinish1
+        ' Error or cancel: only the second pass hides the dialog, so it is hidden here.
+        If e Is Nothing Then RotateFormBGW.Visible = False : Exit Sub
         Dim angle As Nullable(Of Double) = e.Result
         If angle Is Nothing Then
             RotateFormBGW.Visible = False
@@ -987,6 +991,7 @@ Public Class ImageForm
     ''' both passes.
     ''' </summary>
     Private Sub RotateFormBGW_EstimationFinish2(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles RotateFormBGW.EstimationFinish2
+        If e Is Nothing Then Exit Sub
         Dim angle As Nullable(Of Double) = e.Result
         If angle.HasValue AndAlso angle.Value <> 0 Then
             UndoBMP = CurrentBMP.Clone
@@ -1015,6 +1020,31 @@ Public Class ImageForm
         End If
 
         ChangeTimes += 1
+    End Sub
+
+    ''' <summary>
+    ''' Keeps the region box in picture pixels for the next selection, as TransToolStripMenuItem_Click
+    ''' reads it back.
+    ''' </summary>
+    Private Sub LogicFitBoxSave(ByVal ZoomW As Double, ByVal ZoomH As Double)
+        LogicFitBoxLocationF = New PointF(LogicFitBox.LocationF.X / ZoomW, LogicFitBox.LocationF.Y / ZoomH)
+        LogicFitBoxSizeF = New SizeF(LogicFitBox.SizeF.Width / ZoomW, LogicFitBox.SizeF.Height / ZoomH)
+        LogicFitBoxNumRegSizeF = New PointF(LogicFitBox.NumRegSizeF.X / ZoomW, LogicFitBox.NumRegSizeF.Y / ZoomH)
+    End Sub
+
+    Private Sub 解析開始ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Dim ZoomW As Double = PictureBox1.ClientSize.Width / CurrentBMP.Size.Width
+        Dim ZoomH As Double = PictureBox1.ClientSize.Height / CurrentBMP.Size.Height
+        Call LogicFitBoxSave(ZoomW, ZoomH)
+        NumPosEstFormBGW.Location = MdiParent.PointToScreen(MdiParent.ClientRectangle.Location)
+        NumPosEstFormBGW.Size = New Size(278, 109)
+        NumPosEstFormBGW.Process(CurrentBMP, LogicFitBox, ZoomW, ZoomH)
+    End Sub
+
+    Private Sub 選択中止ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
+        Call LogicFitBoxSave(PictureBox1.ClientSize.Width / CurrentBMP.Size.Width, PictureBox1.ClientSize.Height / CurrentBMP.Size.Height)
+        LogicFitBoxVisible = False
+        PictureBox1.ContextMenuStrip = ContextMenuStrip1
     End Sub
 
     Private Sub 値化の閾値ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles 値化の閾値ToolStripMenuItem.Click

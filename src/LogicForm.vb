@@ -52,7 +52,7 @@ Public Class LogicForm
 
         Dim n As Point = GetNextCell(th)
 
-        DoubleBufferDGV1.Item(n.X, n.Y).Selected = True
+        DoubleBufferDGV1.CurrentCell = DoubleBufferDGV1.Item(n.X, n.Y)
 
     End Sub
 
@@ -71,7 +71,7 @@ Public Class LogicForm
 
         Dim n As Point = GetBeforeCell(th)
 
-        DoubleBufferDGV1.Item(n.X, n.Y).Selected = True
+        DoubleBufferDGV1.CurrentCell = DoubleBufferDGV1.Item(n.X, n.Y)
     End Sub
 
     Public Property CurrentCellNum() As NumEstimate

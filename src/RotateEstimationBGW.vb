@@ -15,11 +15,13 @@ Public Class RotateEstimationBGW
         Dim arg() As Object = CType(e.Argument, Object())
         Dim bmp As Bitmap = CType(arg(0), Bitmap)
         e.Result = Process1_TMP(bmp)
+        If BackgroundWorker1.CancellationPending Then e.Cancel = True
     End Sub
     Private Sub BackgroundWorker2_DoWork(ByVal sender As Object, ByVal e As System.ComponentModel.DoWorkEventArgs) Handles BackgroundWorker2.DoWork
         Dim arg() As Object = CType(e.Argument, Object())
         Dim bmp As Bitmap = CType(arg(0), Bitmap)
         e.Result = Process2_TMP(bmp)
+        If BackgroundWorker2.CancellationPending Then e.Cancel = True
     End Sub
 
     Private Sub BackgroundWorker1_ProgressChanged(ByVal sender As Object, ByVal e As System.ComponentModel.ProgressChangedEventArgs) Handles BackgroundWorker1.ProgressChanged
@@ -57,6 +59,12 @@ Public Class RotateEstimationBGW
         ' lets the hide be painted before this handler returns.
         Me.Visible = False
         My.Application.DoEvents()
+    End Sub
+
+    Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
+        ' CancelAsync only raises CancellationPending, which DoWork reads once its pass is done.
+        BackgroundWorker1.CancelAsync()
+        BackgroundWorker2.CancelAsync()
     End Sub
 
     Public Sub Process1(ByRef bmp As Bitmap)
