@@ -798,12 +798,12 @@ Public Class ImageForm
         Debug.Print(bin.GetLength(0).ToString & "  " & bin.GetLength(1).ToString)
 
         x = CalcLib.Find_MORE(Wsum, bin.GetLength(0) * 0.3)
-        If x.Length < 2 OrElse (x(0) > bin.GetLength(1) * 0.3 OrElse _
+        If IsNothing(x) OrElse x.Length < 2 OrElse (x(0) > bin.GetLength(1) * 0.3 OrElse _
             x(x.Length - 1) < bin.GetLength(1) * 0.7) Then
             Return Nothing
         End If
         y = CalcLib.Find_MORE(Hsum, bin.GetLength(1) * 0.3)
-        If y.Length < 2 OrElse (y(0) > bin.GetLength(0) * 0.3 OrElse _
+        If IsNothing(y) OrElse y.Length < 2 OrElse (y(0) > bin.GetLength(0) * 0.3 OrElse _
             y(y.Length - 1) < bin.GetLength(0) * 0.7) Then
             Return Nothing
         End If

@@ -75,6 +75,7 @@ Public Class MainWindow
         f.recDir = recDir
         f.CurrentBMP = result(1)
         f.CurrentBMPGS = result(0)
+        f.UndoToolStripMenuItemEnable = False
         AddHandler f.NumEstimationFinished, Sub(s, ev) ShowLogicForm(f)
         AddHandler f.NumEstInfoShow, Sub(s, ev) ShowNumEstInfo(f, CType(f.Tag, LogicForm))
 

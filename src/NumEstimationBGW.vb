@@ -95,6 +95,8 @@ Public Class NumEstimationBGW
             Next
         Next
 
+        ' 中止 is read once every cell is done.
+        If BackgroundWorker1.CancellationPending Then e.Cancel = True : Exit Sub
         ' Element 0 holds the first group and element 1 the second, each indexed like its
         ' rectangle array.
         e.Result = New NumEstimate()(,) {rp0, rp1}
