@@ -53,6 +53,22 @@ Public Class ImageTests
     End Sub
 
     <Fact>
+    Public Sub UnsupportedPixelFormatIsWarnedAndOpensNothing()
+        Dim path As String = IO.Path.Combine(IO.Path.GetTempPath, "four-bit.bmp")
+        Using b As New Bitmap(8, 8, Imaging.PixelFormat.Format4bppIndexed)
+            b.Save(path, Imaging.ImageFormat.Bmp)
+        End Using
+        Dim mw As MainWindow = NewMainWindow()
+        mw.Show()
+        Messages.Clear()
+        mw.OpenImage(path)
+        Pump(Function() Messages.Count > 0)
+        Assert.Equal({"対応していないピクセルフォーマット画像です。"}, Messages)
+        Assert.Empty(mw.MdiChildren)
+        mw.Dispose()
+    End Sub
+
+    <Fact>
     Public Sub ThresholdOutsideZeroTo255IsRefused()
         Dim mw As MainWindow = NewMainWindow()
         Dim f As ImageForm = OpenPicture(mw, HalfPicture())

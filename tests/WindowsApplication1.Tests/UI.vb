@@ -114,7 +114,8 @@ Module UI
     Public Function Clues(ByVal block(,) As NumEstimate) As Integer()()
         Dim r(block.GetLength(0) - 1)() As Integer
         For i As Integer = 0 To block.GetLength(0) - 1
-            r(i) = Enumerable.Range(0, block.GetLength(1)).Select(Function(k) block(i, k).Num).Where(Function(n) n <> 0).ToArray
+            Dim line As Integer = i
+            r(i) = Enumerable.Range(0, block.GetLength(1)).Select(Function(k) block(line, k).Num).Where(Function(n) n <> 0).ToArray
         Next
         Return r
     End Function
