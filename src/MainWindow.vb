@@ -84,6 +84,8 @@ Public Class MainWindow
         g.Show()
         g.CurrentBMP = f.CurrentBMPGS
         AddHandler f.RenewCurrentBMPGS, Sub(s, ev) g.CurrentBMP = f.CurrentBMPGS
+        ' The grey-scale window shows the ImageForm's own bitmap, which goes with the ImageForm.
+        AddHandler f.FormClosed, Sub(s, ev) g.Close()
 
         f.Show()
         f.ViewImage(5)
@@ -101,7 +103,10 @@ Public Class MainWindow
         lf.NumData = f.NumEst
         lf.EstimationFlag = True
         f.Tag = lf
-        AddHandler lf.CellChangeForm, Sub(s, ev) f.FocusCell = New Point(ev.ColumnIndex, ev.RowIndex)
+        Dim focus As LogicForm.CellChangeFormEventHandler = Sub(s, ev) If Not f.IsDisposed Then f.FocusCell = New Point(ev.ColumnIndex, ev.RowIndex)
+        AddHandler lf.CellChangeForm, focus
+        ' Mono's grid reports the loss of its current cell as the window closes, so the focus lets go first.
+        AddHandler lf.FormClosing, Sub(s, ev) RemoveHandler lf.CellChangeForm, focus
         AddHandler lf.NumEstInfoShow, Sub(s, ev) ShowNumEstInfo(f, lf)
         AddHandler lf.FormClosed, Sub(s, ev) f.LogicFormFinish()
         f.EditLogicNum()

@@ -4,7 +4,7 @@
 ''' </summary>
 Public Class NumEstInfoForm
     Private WithEvents ImageForm1 As ImageForm
-    Private LogicForm1 As LogicForm
+    Private WithEvents LogicForm1 As LogicForm
 
     Public Sub SetForms(ByVal f As ImageForm, ByVal lf As LogicForm)
         ImageForm1 = f
@@ -18,6 +18,10 @@ Public Class NumEstInfoForm
 
     Private Sub ImageForm1_CellBPMChange(ByVal bmp As Bitmap) Handles ImageForm1.CellBPMChange
         PictureBox1.Image = bmp
+    End Sub
+
+    Private Sub LogicForm1_FormClosed(ByVal sender As Object, ByVal e As System.Windows.Forms.FormClosedEventArgs) Handles LogicForm1.FormClosed
+        Me.Close()
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click

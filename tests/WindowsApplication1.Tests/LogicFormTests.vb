@@ -103,6 +103,26 @@ Public Class LogicFormTests
         Assert.Equal(New Point(5, 0), lf.DoubleBufferDGV1.CurrentCell.Location())
         mw.Dispose()
     End Sub
+
+    <Fact>
+    Public Sub ClosingThePictureAndThenItsPuzzleLeavesMainWindowRunning()
+        Dim mw As MainWindow = NewMainWindow()
+        Dim f As ImageForm = OpenPicture(mw, DataFile("puzzle.png"))
+        Analyse(f)
+        Dim lf As LogicForm = mw.MdiChildren.OfType(Of LogicForm).Single
+        lf.数字解析結果の修正ToolStripMenuItem.PerformClick()
+        f.Close()
+        Pump(Function() f.IsDisposed)
+        Assert.Empty(mw.MdiChildren.OfType(Of ImageFormGS))
+        lf.NextCellView(3)
+        lf.Close()
+        For i As Integer = 1 To 20
+            Application.DoEvents()
+        Next
+        Assert.Empty(mw.OwnedForms.OfType(Of NumEstInfoForm).Where(Function(w) Not w.IsDisposed))
+        Assert.False(mw.IsDisposed)
+        mw.Dispose()
+    End Sub
 End Class
 
 Friend Module CellLocation
