@@ -43,25 +43,27 @@ Public Class LogicFormTests
         lf.Dispose()
     End Sub
 
+    ''' <summary>
+    ''' Types text into a grid cell as the user does and commits it.
+    ''' </summary>
+    Private Sub Type(ByVal lf As LogicForm, ByVal column As Integer, ByVal row As Integer, ByVal text As String)
+        lf.DoubleBufferDGV1.CurrentCell = lf.DoubleBufferDGV1.Item(column, row)
+        lf.DoubleBufferDGV1.BeginEdit(True)
+        lf.DoubleBufferDGV1.EditingControl.Text = text
+        lf.DoubleBufferDGV1.EndEdit()
+    End Sub
+
     <Fact>
     Public Sub EditingNarrowsDigitsKeepsSlashesAndClears()
         Dim lf As LogicForm = NewLogicForm(PuzzleCols, PuzzleRows)
-        Dim tb As New TextBox With {.Text = "１２a"}
-        Invoke(lf, "TextBox_TextChanged_Num", tb, EventArgs.Empty)
-        Assert.Equal("12", tb.Text)
-        tb.Text = "x／"
-        Invoke(lf, "TextBox_TextChanged_ANS", tb, EventArgs.Empty)
-        Assert.Equal("/", tb.Text)
-
         ' A clue typed into the top block: column 6 is the second answer column.
-        lf.DoubleBufferDGV1.CurrentCell = lf.DoubleBufferDGV1.Item(6, 0)
-        Dim e As New DataGridViewCellParsingEventArgs(0, 6, "007", GetType(String), lf.DoubleBufferDGV1.DefaultCellStyle)
-        Invoke(lf, "DoubleBufferDGV1_CellParsing", lf.DoubleBufferDGV1, e)
-        Assert.Equal("7", e.Value)
+        Type(lf, 6, 0, "００７")
+        Assert.Equal("7", lf.DoubleBufferDGV1.Item(6, 0).Value)
         Assert.Equal(7, lf.NumData(0)(1, 0).Num)
         Assert.Equal(-1.0, lf.NumData(0)(1, 0).Est)
 
-        lf.DoubleBufferDGV1.Item(5, 5).Value = "/"
+        Type(lf, 5, 5, "x／")
+        Assert.Equal("/", lf.DoubleBufferDGV1.Item(5, 5).Value)
         lf.解答領域のクリアToolStripMenuItem.PerformClick()
         Assert.Null(lf.DoubleBufferDGV1.Item(5, 5).Value)
         lf.拡大ToolStripMenuItem.PerformClick()
