@@ -84,6 +84,10 @@ Partial Module NumEstimationLib
         Return SortingArea(kept.ToArray)
     End Function
 
+    Private Function IsInk(ByVal img(,) As Byte, ByVal p As Point) As Boolean
+        Return p.X >= 0 AndAlso p.Y >= 0 AndAlso p.X < img.GetLength(1) AndAlso p.Y < img.GetLength(0) AndAlso img(p.Y, p.X) = 1
+    End Function
+
     Private Sub MarkComponent(ByVal img(,) As Byte, ByVal seen(,) As Boolean, ByVal x As Integer, ByVal y As Integer)
         Dim stack As New Stack(Of Point)
         seen(y, x) = True
@@ -91,13 +95,10 @@ Partial Module NumEstimationLib
         Do While stack.Count > 0
             Dim p As Point = stack.Pop
             For d As Integer = 0 To 7
-                Dim nx As Integer = p.X + NeighbourX(d)
-                Dim ny As Integer = p.Y + NeighbourY(d)
-                If nx >= 0 And ny >= 0 And nx < img.GetLength(1) And ny < img.GetLength(0) Then
-                    If img(ny, nx) = 1 And Not seen(ny, nx) Then
-                        seen(ny, nx) = True
-                        stack.Push(New Point(nx, ny))
-                    End If
+                Dim q As New Point(p.X + NeighbourX(d), p.Y + NeighbourY(d))
+                If IsInk(img, q) AndAlso Not seen(q.Y, q.X) Then
+                    seen(q.Y, q.X) = True
+                    stack.Push(q)
                 End If
             Next
         Loop
@@ -119,9 +120,7 @@ Partial Module NumEstimationLib
             For k = 1 To 8
                 d = (back + k) Mod 8
                 q = New Point(p.X + NeighbourX(d), p.Y + NeighbourY(d))
-                If q.X >= 0 And q.Y >= 0 And q.X < img.GetLength(1) And q.Y < img.GetLength(0) Then
-                    If img(q.Y, q.X) = 1 Then Exit For
-                End If
+                If IsInk(img, q) Then Exit For
             Next
             ' A single pixel has no neighbour to step to.
             If k > 8 Then Exit Do
