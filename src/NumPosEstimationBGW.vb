@@ -1,9 +1,9 @@
 Public Class NumPosEstimationBGW
 
     ''' <summary>
-    ''' Names are appended directly, so the trailing backslash is required.
+    ''' Names are appended directly, so the trailing separator is required.
     ''' </summary>
-    Private debugFolder As String = Application.StartupPath & "\デバッグ\"
+    Private debugFolder As String = System.IO.Path.Combine(Application.StartupPath, "デバッグ") & System.IO.Path.DirectorySeparatorChar
 
     Public Sub Process(ByRef bmp As Bitmap, ByRef Logic As LogicFitBoxControl, ByRef ZoomW As Double, ByRef ZoomH As Double)
         ProgressBar1.Value = 0

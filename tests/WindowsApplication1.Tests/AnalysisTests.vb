@@ -86,16 +86,24 @@ Public Class AnalysisTests
     End Sub
 
     <Fact>
-    Public Sub DebugFlagSavesTheFoundFrame()
+    Public Sub DebugFlagSavesItsStageInTheFolderBesideTheProgram()
         Dim mw As MainWindow = NewMainWindow()
         Dim f As ImageForm = OpenPicture(mw, DataFile("puzzle.png"))
-        Dim dir As String = IO.Path.Combine(IO.Path.GetTempPath, "debug-images") & IO.Path.DirectorySeparatorChar
-        If IO.Directory.Exists(dir) Then IO.Directory.Delete(dir, True)
-        SetField(Field(Of NumPosEstimationBGW)(f, "NumPosEstFormBGW"), "debugFolder", dir)
+        ' The build makes the folder beside the program; a test run's program is the SDK's test host.
+        Dim dir As String = IO.Path.Combine(Application.StartupPath, "デバッグ")
+        Dim made As Boolean = Not IO.Directory.Exists(dir)
+        IO.Directory.CreateDirectory(dir)
         f.DebugNumber = 7
-        f.DebugFlag(0) = True
+        f.DebugFlag(1) = True
+        Messages.Clear()
         Analyse(f)
-        Assert.True(IO.File.Exists(dir & "ロジック領域_007.bmp"))
+        Dim saved() As String = IO.Directory.GetFiles(dir, "上部_縦の塊007_*.bmp")
+        For Each file As String In saved
+            IO.File.Delete(file)
+        Next
+        If made Then IO.Directory.Delete(dir)
+        Assert.Empty(Messages)
+        Assert.Equal(PuzzleCols.Length, saved.Length)
         mw.Dispose()
     End Sub
 End Class
