@@ -1024,25 +1024,25 @@ Public Class ImageForm
 
     ''' <summary>
     ''' Keeps the region box in picture pixels for the next selection, as TransToolStripMenuItem_Click
-    ''' reads it back.
+    ''' reads it back. The zoom of the picture shown is kept in ZoomW and ZoomH.
     ''' </summary>
-    Private Sub LogicFitBoxSave(ByVal ZoomW As Double, ByVal ZoomH As Double)
+    Private Sub LogicFitBoxSave()
+        ZoomW = PictureBox1.ClientSize.Width / CurrentBMP.Size.Width
+        ZoomH = PictureBox1.ClientSize.Height / CurrentBMP.Size.Height
         LogicFitBoxLocationF = New PointF(LogicFitBox.LocationF.X / ZoomW, LogicFitBox.LocationF.Y / ZoomH)
         LogicFitBoxSizeF = New SizeF(LogicFitBox.SizeF.Width / ZoomW, LogicFitBox.SizeF.Height / ZoomH)
         LogicFitBoxNumRegSizeF = New PointF(LogicFitBox.NumRegSizeF.X / ZoomW, LogicFitBox.NumRegSizeF.Y / ZoomH)
     End Sub
 
     Private Sub 解析開始ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Dim ZoomW As Double = PictureBox1.ClientSize.Width / CurrentBMP.Size.Width
-        Dim ZoomH As Double = PictureBox1.ClientSize.Height / CurrentBMP.Size.Height
-        Call LogicFitBoxSave(ZoomW, ZoomH)
+        Call LogicFitBoxSave()
         NumPosEstFormBGW.Location = MdiParent.PointToScreen(MdiParent.ClientRectangle.Location)
         NumPosEstFormBGW.Size = New Size(278, 109)
         NumPosEstFormBGW.Process(CurrentBMP, LogicFitBox, ZoomW, ZoomH)
     End Sub
 
     Private Sub 選択中止ToolStripMenuItem_Click(ByVal sender As System.Object, ByVal e As System.EventArgs)
-        Call LogicFitBoxSave(PictureBox1.ClientSize.Width / CurrentBMP.Size.Width, PictureBox1.ClientSize.Height / CurrentBMP.Size.Height)
+        Call LogicFitBoxSave()
         LogicFitBoxVisible = False
         PictureBox1.ContextMenuStrip = ContextMenuStrip1
     End Sub
