@@ -1132,10 +1132,10 @@ Public Class NumPosEstimationBGW
         Dim newBinRegSize As Rectangle
         For i As Integer = 0 To (bin.Length / 2) - 1
 
-            newBinRegSize.X = linepos(0, 0) + bin(i * 2)
-            newBinRegSize.Y = linepos(1, 0)
-            newBinRegSize.Width = bin(i * 2 + 1) - bin(i * 2) + 1
-            newBinRegSize.Height = linepos(5, 1) - linepos(1, 0) + 1
+            newBinRegSize.X = linepos(4, 0)
+            newBinRegSize.Y = linepos(5, 0) + bin(i * 2)
+            newBinRegSize.Width = linepos(0, 1) - linepos(4, 0) + 1
+            newBinRegSize.Height = bin(i * 2 + 1) - bin(i * 2) + 1
 
             binBmp = bmp.Clone(newBinRegSize, bmp.PixelFormat)
             binBmp.Save(debugFolder & "左部_横の塊" & _DebugNumber.ToString("000") & "_" & i.ToString("000") & ".bmp", System.Drawing.Imaging.ImageFormat.Bmp)

@@ -95,15 +95,25 @@ Public Class AnalysisTests
         IO.Directory.CreateDirectory(dir)
         f.DebugNumber = 7
         f.DebugFlag(1) = True
+        f.DebugFlag(6) = True
         Messages.Clear()
         Analyse(f)
         Dim saved() As String = IO.Directory.GetFiles(dir, "上部_縦の塊007_*.bmp")
-        For Each file As String In saved
+        Dim rows() As String = IO.Directory.GetFiles(dir, "左部_横の塊007_*.bmp")
+        Dim rowSizes As New List(Of Size)
+        For Each file As String In rows
+            Using bmp As New Bitmap(file)
+                rowSizes.Add(bmp.Size)
+            End Using
+        Next
+        For Each file As String In saved.Concat(rows)
             IO.File.Delete(file)
         Next
         If made Then IO.Directory.Delete(dir)
         Assert.Empty(Messages)
         Assert.Equal(PuzzleCols.Length, saved.Length)
+        Assert.Equal(PuzzleRows.Length, rows.Length)
+        Assert.All(rowSizes, Sub(s) Assert.True(s.Width > s.Height, s.ToString))
         mw.Dispose()
     End Sub
 End Class
