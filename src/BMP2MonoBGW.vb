@@ -111,6 +111,7 @@ Public Class BMP2MonoBGW
 
         'ビットマップに変換
         binBMP = MatrixBWtoBMP8bppIndexed(matBW, bmp.HorizontalResolution, bmp.VerticalResolution)
+        bmp.Dispose()
         If BackgroundWorker1.CancellationPending = True Then e.Cancel = True : Exit Sub
 
         ' Consumers unpack by index, so this order is part of the BMP2MonoFinish contract.
@@ -349,8 +350,9 @@ Public Class BMP2MonoBGW
                 a = src(idx + 3)
                 m(j, i) = CByte(r * 0.299 + g * 0.587 + b * 0.114)
                 ' A fully transparent pixel becomes 0 whatever its color, so any positive
-                ' threshold makes it black. Partial alpha is ignored.
-                If a = 0 Then
+                ' threshold makes it black. Partial alpha is ignored. In 32bppRgb the fourth byte
+                ' is unused and often 0, so it is not read as alpha.
+                If a = 0 AndAlso bmp.PixelFormat = Imaging.PixelFormat.Format32bppArgb Then
                     m(j, i) = 0
                 End If
             Next

@@ -8,7 +8,9 @@ Module BMPLib
     Public Function RotateBMP(ByRef Source As Bitmap, ByRef Degree As Double, ByRef flag As Boolean) As Bitmap
         Dim rbmp As Bitmap = RotateBMP(Source, Degree)
         If flag = True Then
-            Return Clip(rbmp)
+            Dim clipped As Bitmap = Clip(rbmp)
+            rbmp.Dispose()
+            Return clipped
         Else
             Return rbmp
         End If
@@ -17,7 +19,9 @@ Module BMPLib
     Public Function RotateBMPGS(ByRef Source As Bitmap, ByRef Degree As Double, ByRef flag As Boolean) As Bitmap
         Dim rbmp As Bitmap = RotateBMPGS(Source, Degree)
         If flag = True Then
-            Return Clip(rbmp)
+            Dim clipped As Bitmap = Clip(rbmp)
+            rbmp.Dispose()
+            Return clipped
         Else
             Return rbmp
         End If
@@ -26,7 +30,9 @@ Module BMPLib
     Public Function RotateBMP24bpp(ByRef Source As Bitmap, ByRef Degree As Double, ByRef flag As Boolean) As Bitmap
         Dim rbmp As Bitmap = RotateBMP24bpp(Source, Degree)
         If flag = True Then
-            Return Clip(rbmp)
+            Dim clipped As Bitmap = Clip(rbmp)
+            rbmp.Dispose()
+            Return clipped
         Else
             Return rbmp
         End If
@@ -77,13 +83,13 @@ Module BMPLib
         Next
         ' Padding is added only after the last content column. The clamp keeps the rectangle
         ' inside the bitmap so Clone can take it. With 100 columns and content in 5..94, 5 + 90 -
-        ' 1 + 10 = 104 exceeds 100, so the width becomes 95 and ends at the right edge.
-        If rect.X + rect.Width - 1 + 10 > src.Width Then
+        ' 1 + 10 = 104 passes the last column 99, so the width becomes 95 and ends at the right edge.
+        If rect.X + rect.Width - 1 + 10 > src.Width - 1 Then
             rect.Width = src.Width - rect.X
         Else
             rect.Width = rect.Width + 10
         End If
-        If rect.Y + rect.Height - 1 + 10 > src.Height Then
+        If rect.Y + rect.Height - 1 + 10 > src.Height - 1 Then
             rect.Height = src.Height - rect.Y
         Else
             rect.Height = rect.Height + 10

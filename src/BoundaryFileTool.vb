@@ -40,6 +40,7 @@ Public Class BoundaryFileTool
             ar = AreaModelLoad(_BoFileList(_fileNum))
             Dim a As Bitmap
             a = NumEstimationLib.BorderImage(ar)
+            If PictureBox1.Image IsNot Nothing Then PictureBox1.Image.Dispose()
             PictureBox1.Image = a
             ' The counter is one-based: index 1 of 5 files shows "(2/5)".
             TextBox1.Text = Path.GetFileName(_BoFileList(_fileNum)) & " (" & (_fileNum + 1).ToString & "/" & _BoFileList.Length.ToString & ")"
@@ -50,7 +51,7 @@ Public Class BoundaryFileTool
 
     Private Function BoundaryFileList(ByVal recdir As String) As String()
         If Directory.Exists(recdir) = False Then
-            Return Nothing
+            Return New String() {}
         End If
         Dim files() As String
         ' The pattern matches only names with a single character between "Boundary_" and the next

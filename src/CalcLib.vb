@@ -48,7 +48,6 @@ Module CalcLib
                 cnt = cnt + 1
             End If
         Next
-        cnt = cnt - 1
         If cnt > 0 Then
             ReDim Preserve ret(cnt - 1)
         Else
@@ -68,7 +67,6 @@ Module CalcLib
                 cnt = cnt + 1
             End If
         Next
-        cnt = cnt - 1
         If cnt > 0 Then
             ReDim Preserve ret(cnt - 1)
         Else

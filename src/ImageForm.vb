@@ -254,7 +254,7 @@ Public Class ImageForm
         If Not FocusCellChenged AndAlso p.X >= PosEst(1).GetLength(1) AndAlso p.Y < PosEst(0).GetLength(1) Then
             FocusPos = PosEst(0)(p.X - PosEst(1).GetLength(1), p.Y)
             FocusCellFlag = True
-        ElseIf p.X < PosEst(1).GetLength(1) AndAlso p.Y >= PosEst(0).GetLength(1) Then
+        ElseIf Not FocusCellChenged AndAlso p.X < PosEst(1).GetLength(1) AndAlso p.Y >= PosEst(0).GetLength(1) Then
             FocusPos = PosEst(1)(p.Y - PosEst(0).GetLength(1), p.X)
             FocusCellFlag = True
         Else
@@ -613,10 +613,14 @@ Public Class ImageForm
         Dim gr As Graphics = e.Graphics
 
         If ManualLineViewFlag Or ManualAdjustFlag Then
-            gr.DrawLine(New Pen(Color.Red, 1), StartPoint, EndPoint)
+            Using p As New Pen(Color.Red, 1)
+                gr.DrawLine(p, StartPoint, EndPoint)
+            End Using
         End If
         If _ClipBoxViewFlag Or _ClipFlag Then
-            gr.DrawRectangles(New Pen(Color.FromArgb(255, Color.Red), 1), New RectangleF() {srec})
+            Using p As New Pen(Color.FromArgb(255, Color.Red), 1)
+                gr.DrawRectangles(p, New RectangleF() {srec})
+            End Using
 
         End If
 
@@ -692,7 +696,6 @@ Public Class ImageForm
             AutoAngleAdjust.Enabled = False
             ManualAngleAjust.Checked = True
         End If
-        ChangeTimes += 1
     End Sub
 
 
@@ -715,6 +718,7 @@ Public Class ImageForm
                 If Not IsNothing(CurrentBMPGS) Then
                     CurrentBMPGS = BMPLib.RotateBMPGS(CurrentBMPGS, dgree)
                 End If
+                ChangeTimes += 1
 
             End If
 
@@ -942,6 +946,9 @@ Public Class ImageForm
 
 
     Public Sub AutoAngleAdjust_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles AutoAngleAdjust.Click
+        ' Region selection sets AutoRotateResFlag after this call, so a correction started alone
+        ' or one that failed before does not go on to the selection.
+        AutoRotateResFlag = False
         RotateFormBGW.Location = MdiParent.PointToScreen(MdiParent.ClientRectangle.Location)
         RotateFormBGW.Size = New Size(278, 109)
         RotateFormBGW.Process1(CurrentBMP)

@@ -568,7 +568,7 @@ Public Class LogicANSNEW
 
             chk = 0
             Dim i As Integer
-            For i = pos To pos - 1
+            For i = ys To pos - 1
                 If WK(i, x) = 1 Then
                     ys = i - XH(x, pn)
                     pos = i

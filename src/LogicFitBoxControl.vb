@@ -34,7 +34,7 @@ Public Class LogicFitBoxControl
     Private Const WM_LBUTTONUP As Integer = &H202
     Private Const WM_MOUSEMOVE As Integer = 512
     Private Const WM_DESTROY As Integer = 2
-    Private Const WM_RBUTTONDOWN As Integer = &H201
+    Private Const WM_RBUTTONDOWN As Integer = &H204
     Private Const WM_NCRBUTTONDOWN As Integer = &HA4
     Private Const HTCLIENT As Integer = 1
     Private Const HTCAPTION As Integer = 2
@@ -176,7 +176,7 @@ Public Class LogicFitBoxControl
             Case WM_MOUSEMOVE
                 Main_OnMouseMove(m)
             Case WM_DESTROY
-                PostQuitMessage(0)
+                MyBase.WndProc(m)
             Case WM_NCRBUTTONDOWN
                 Main_OnNCRButtonDown(m)
             Case Else
@@ -195,7 +195,9 @@ Public Class LogicFitBoxControl
     End Sub
 
     Private Sub Main_OnNCRButtonDown(ByRef m As Message)
-        Call SendMessage(Me.Handle, WM_RBUTTONDOWN, HTCAPTION, CInt(m.LParam))
+        ' LParam holds the cursor in screen coordinates, and WM_RBUTTONDOWN takes client ones.
+        Dim p As Point = PointToClient(New Point(m.LParam.ToInt32()))
+        Call SendMessage(Me.Handle, WM_RBUTTONDOWN, HTCAPTION, (p.Y << 16) Or (p.X And &HFFFF))
     End Sub
     Private Sub Main_OnNCLButtonDown(ByRef m As Message)
         Select Case m.WParam.ToInt32
@@ -1061,22 +1063,23 @@ Public Class LogicFitBoxControl
         nRight = Me.ClientSize.Height
 
         ' 赤線
-        pe.Graphics.DrawLine(New Pen(Color.FromArgb(175, LogicalFitColor), s_nDrawWidth), _
+        Dim solidPen As New Pen(Color.FromArgb(175, LogicalFitColor), s_nDrawWidth)
+        pe.Graphics.DrawLine(solidPen, _
                              _NumRegSize.X, nItrSize - 1, _
                              nBottom, nItrSize - 1)
-        pe.Graphics.DrawLine(New Pen(Color.FromArgb(175, LogicalFitColor), s_nDrawWidth), _
+        pe.Graphics.DrawLine(solidPen, _
                              nBottom - nItrSize, 0, _
                              nBottom - nItrSize, nRight)
-        pe.Graphics.DrawLine(New Pen(Color.FromArgb(175, LogicalFitColor), s_nDrawWidth), _
+        pe.Graphics.DrawLine(solidPen, _
                              nItrSize - 1, _NumRegSize.Y, _
                              nItrSize - 1, nRight)
-        pe.Graphics.DrawLine(New Pen(Color.FromArgb(175, LogicalFitColor), s_nDrawWidth), _
+        pe.Graphics.DrawLine(solidPen, _
                              0, nRight - nItrSize, _
                              nBottom, nRight - nItrSize)
-        pe.Graphics.DrawLine(New Pen(Color.FromArgb(175, LogicalFitColor), s_nDrawWidth), _
+        pe.Graphics.DrawLine(solidPen, _
                              0, _NumRegSize.Y - nItrSize + 1, _
                              nBottom, _NumRegSize.Y - nItrSize + 1)
-        pe.Graphics.DrawLine(New Pen(Color.FromArgb(175, LogicalFitColor), s_nDrawWidth), _
+        pe.Graphics.DrawLine(solidPen, _
                              _NumRegSize.X - nItrSize + 1, 0, _
                              _NumRegSize.X - nItrSize + 1, nRight)
 
@@ -1087,5 +1090,7 @@ Public Class LogicFitBoxControl
         ' rest of the frame is solid at alpha 175 of 255.
         pe.Graphics.DrawLine(dashPen, 0, nItrSize - 1, _NumRegSize.X - nItrSize + 1, nItrSize - 1)
         pe.Graphics.DrawLine(dashPen, nItrSize - 1, 0, nItrSize - 1, _NumRegSize.Y - nItrSize + 1)
+        solidPen.Dispose()
+        dashPen.Dispose()
     End Sub
 End Class

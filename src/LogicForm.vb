@@ -421,7 +421,9 @@ Public Class LogicForm
                         form.LineAlignment = StringAlignment.Center
                         form.Alignment = StringAlignment.Center
 
-                        e.Graphics.DrawString(s, font, New SolidBrush(d), e.CellBounds, form)
+                        Using b As New SolidBrush(d)
+                            e.Graphics.DrawString(s, font, b, e.CellBounds, form)
+                        End Using
                     End Using
                 End Using
             End If
@@ -434,7 +436,9 @@ Public Class LogicForm
                         form.LineAlignment = StringAlignment.Center
                         form.Alignment = StringAlignment.Center
 
-                        e.Graphics.DrawString(s, font, New SolidBrush(d), e.CellBounds, form)
+                        Using b As New SolidBrush(d)
+                            e.Graphics.DrawString(s, font, b, e.CellBounds, form)
+                        End Using
                     End Using
                 End Using
             End If
@@ -497,7 +501,8 @@ Public Class LogicForm
     Private Sub DoubleBufferDGV1_CurrentCellChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles DoubleBufferDGV1.CurrentCellChanged
         ' CellChangeFormEvent is the delegate field VB generates for CellChangeForm; the check
         ' skips building the arguments when nobody listens.
-        If Object.Equals(CellChangeFormEvent, Nothing) = False Then
+        ' Columns being rebuilt leave no current cell, and there is nothing to report then.
+        If Object.Equals(CellChangeFormEvent, Nothing) = False AndAlso DoubleBufferDGV1.CurrentCell IsNot Nothing Then
             Dim ep As New CellEventArgs()
             ep.ColumnIndex = DoubleBufferDGV1.CurrentCell.ColumnIndex
             ep.RowIndex = DoubleBufferDGV1.CurrentCell.RowIndex

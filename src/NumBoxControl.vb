@@ -162,7 +162,7 @@ Public Class NumBoxControl
             Case WM_MOUSEMOVE
                 Main_OnMouseMove(m)
             Case WM_DESTROY
-                PostQuitMessage(0)
+                MyBase.WndProc(m)
             Case WM_NCRBUTTONDOWN
                 Main_OnNCRButtonDown(m)
             ' Client-area presses are consumed here and never reach the base handler.
@@ -184,8 +184,10 @@ Public Class NumBoxControl
     End Sub
 
     Private Sub Main_OnNCRButtonDown(ByRef m As Message)
-        ' Call the system characteristic function
-        SendMessage(Me.Handle, WM_RBUTTONDOWN, 2, m.LParam)
+        ' Call the system characteristic function. LParam holds the cursor in screen
+        ' coordinates, and WM_RBUTTONDOWN takes client ones.
+        Dim p As Point = Me.PointToClient(New Point(m.LParam.ToInt32))
+        SendMessage(Me.Handle, WM_RBUTTONDOWN, 2, (p.Y << 16) Or (p.X And &HFFFF))
     End Sub
 
     Private Sub Main_OnNCLButtonDown(ByRef m As Message)
@@ -755,6 +757,7 @@ Public Class NumBoxControl
 
         ' Fill the rectangle with a solid SolidBrush.
         g.FillRectangle(myBrush, 0, 0, Me.Width, Me.Height)
+        myBrush.Dispose()
 
     End Sub
 

@@ -71,6 +71,7 @@ Public Class NumEstimationBGW
 
         Dim rp0(pos(0).GetLength(0) - 1, pos(0).GetLength(1) - 1) As NumEstimate
         For ix = 0 To pos(0).GetLength(0) - 1
+            If BackgroundWorker1.CancellationPending Then e.Cancel = True : Exit Sub
             For iy = 0 To pos(0).GetLength(1) - 1
                 ' Clone throws if a rectangle lies outside the bitmap, and the exception arrives
                 ' in e.Error.
@@ -83,6 +84,7 @@ Public Class NumEstimationBGW
 
         Dim rp1(pos(1).GetLength(0) - 1, pos(1).GetLength(1) - 1) As NumEstimate
         For ix = 0 To pos(1).GetLength(0) - 1
+            If BackgroundWorker1.CancellationPending Then e.Cancel = True : Exit Sub
             For iy = 0 To pos(1).GetLength(1) - 1
 
                 num2 = NumEstimationDo(bmp.Clone(pos(1)(ix, iy), bmp.PixelFormat), _desc_model, numDescriptor)
@@ -95,7 +97,8 @@ Public Class NumEstimationBGW
             Next
         Next
 
-        ' 中止 is read once every cell is done.
+        bmp.Dispose()
+        ' 中止 is read before each line of cells and once every cell is done.
         If BackgroundWorker1.CancellationPending Then e.Cancel = True : Exit Sub
         ' Element 0 holds the first group and element 1 the second, each indexed like its
         ' rectangle array.

@@ -176,6 +176,7 @@ Public Class NumPosEstimationBGW
 
         '数字領域推定
         Dim NumReg_LEFT As Rectangle(,) = NumPosEstimate_LEFT(bmp, numBins_LEFT, LinePos, CInt(LineThickness_L), CInt(Yobun_L))
+        bmp.Dispose()
         If IsNothing(NumReg_LEFT) Then Exit Sub
 
         ' Index 0 holds the top rectangles as (column, clue) and index 1 the left ones as (row,
@@ -217,6 +218,7 @@ Public Class NumPosEstimationBGW
 
             NumIndex(i) = NumClip_TOP(HokanBmp, LineW, NumW)
             If _DebugFlag(3) Then CheckPOS_TOP(HokanBmp, NumIndex(i), i)
+            HokanBmp.Dispose()
         Next
 
         ' Odd boundary lists are trimmed with the same shorter-end rule as the bins in DoWork
@@ -271,6 +273,7 @@ Public Class NumPosEstimationBGW
 
                 ' Only X and Width change; Y and Height keep the values from the first pass.
                 Dim clipPos() As Integer = NumClip_TOP2(HokanBmp, LineW)
+                HokanBmp.Dispose()
                 'クロップに応じて，長方形の切り取り幅を減らす
                 HokanRect.X = HokanRect.X + clipPos(0)
                 HokanRect.Width = clipPos(1) - clipPos(0) + 1
@@ -279,6 +282,7 @@ Public Class NumPosEstimationBGW
                 If _DebugFlag(5) Then
                     HokanBmp = bmp.Clone(HokanRect, bmp.PixelFormat)
                     HokanBmp.Save(debugFolder & "Top_NumReg" & _DebugNumber.ToString("000") & "_" & j.ToString("000") & "_" & i.ToString("000") & ".bmp", System.Drawing.Imaging.ImageFormat.Bmp)
+                    HokanBmp.Dispose()
                 End If
 
                 region(j) = HokanRect
@@ -372,6 +376,7 @@ Public Class NumPosEstimationBGW
 
             NumIndex(i) = NumClip_LEFT(HokanBmp, LineW, NumW)
             If _DebugFlag(8) Then CheckPOS_LEFT(HokanBmp, NumIndex(i), i)
+            HokanBmp.Dispose()
         Next
 
         CheckNumInd_Left(NumIndex)
@@ -417,6 +422,7 @@ Public Class NumPosEstimationBGW
                 If _DebugFlag(9) Then HokanBmp.Save(debugFolder & "左部_数字領域余分" & _DebugNumber.ToString("000") & "_" & j.ToString("000") & "_" & i.ToString("000") & ".bmp", System.Drawing.Imaging.ImageFormat.Bmp)
 
                 Dim clipPos() As Integer = NumClip_LEFT2(HokanBmp, LineW)
+                HokanBmp.Dispose()
                 'クロップに応じて，長方形の切り取り幅を減らす
                 HokanRect.Y = HokanRect.Y + clipPos(0)
                 HokanRect.Height = clipPos(1) - clipPos(0) + 1
@@ -425,6 +431,7 @@ Public Class NumPosEstimationBGW
                 If _DebugFlag(10) Then
                     HokanBmp = bmp.Clone(HokanRect, bmp.PixelFormat)
                     HokanBmp.Save(debugFolder & "Left_NumReg" & _DebugNumber.ToString("000") & "_" & j.ToString("000") & "_" & i.ToString("000") & ".bmp", System.Drawing.Imaging.ImageFormat.Bmp)
+                    HokanBmp.Dispose()
                 End If
 
                 region(j) = HokanRect
@@ -1380,8 +1387,8 @@ Public Class NumPosEstimationBGW
 
     Private Sub CheckLogicRegion(ByRef bmp As Bitmap, ByRef Linepos(,) As Integer)
         ' Debug image of both edges of all six lines, drawn with value 2; the matrix is indexed
-        ' (row, column). Only this method creates the debug folder, and saves under flags 1 to 10
-        ' need it to exist.
+        ' (row, column). Turning any flag on creates the debug folder, which the saves under every
+        ' flag need.
         Dim mātorikkusu As Byte(,) = BMPLib.BMP8bppIndexedtoMatrix_KnownPalette(bmp)
         Dim i As Integer
 
@@ -1480,6 +1487,7 @@ Public Class NumPosEstimationBGW
         End Get
         Set(ByVal value As Boolean)
             _DebugFlag(i) = value
+            If value Then System.IO.Directory.CreateDirectory(debugFolder)
         End Set
     End Property
     ''' <summary>

@@ -12,5 +12,4 @@ int GetMessagePos(void) { return 0; }
 int GetDC(int hwnd) { return 0; }
 int ReleaseDC(int hwnd, int hdc) { return 0; }
 int InvertRect(int hdc, const RECT *r) { return 0; }
-void PostQuitMessage(int code) { }
 int SendMessageA(int hwnd, int msg, int wparam, int lparam) { return 0; }

@@ -80,6 +80,8 @@ Public Class AnalysisTests
         f.解析開始ToolStripMenuItem.PerformClick()
         Pump(Function() numEst.Visible)
         Pump(Function() Not numEst.Visible)
+        ' 中止 stops the reading at the next line of cells.
+        Assert.InRange(numEst.ProgressBar1.Value, 0, 50)
         Assert.Null(f.NumEst)
         Assert.Empty(mw.MdiChildren.OfType(Of LogicForm))
         mw.Dispose()

@@ -143,6 +143,24 @@ Public Class ImageTests
     End Sub
 
     <Fact>
+    Public Sub ClipKeepsTheContentWithItsMarginUpToTheEdges()
+        ' Content from 5 to 20 in a 30x30 picture: the 10-pixel margin ends on the last pixel.
+        Dim m(29, 29) As Byte
+        For i As Integer = 5 To 20
+            m(i, i) = 1
+        Next
+        Assert.Equal(New Size(25, 25), BMPLib.Clip(BMPLib.MatrixtoBMP8bppIndexed(m, 96, 96)).Size)
+    End Sub
+
+    <Fact>
+    Public Sub FindMoreAndFindLessReturnEveryMatchingIndex()
+        Assert.Equal({1, 2}, CalcLib.Find_MORE({0, 5, 5}, 5))
+        Assert.Equal({1}, CalcLib.Find_MORE({0, 5}, 5))
+        Assert.Equal({0, 2}, CalcLib.Find_LESS({1, 5, 1}, 5))
+        Assert.Null(CalcLib.Find_LESS({5}, 5))
+    End Sub
+
+    <Fact>
     Public Sub ManualTiltRotatesByTheDrawnLineAndRefusesADot()
         Dim mw As MainWindow = NewMainWindow()
         Dim f As ImageForm = OpenPicture(mw, HalfPicture())

@@ -68,6 +68,11 @@ Public Class LogicFormTests
         Assert.Null(lf.DoubleBufferDGV1.Item(5, 5).Value)
         lf.拡大ToolStripMenuItem.PerformClick()
         Assert.Equal(16, lf.DoubleBufferDGV1.Columns(0).Width)
+
+        ' New clues rebuild the grid while a picture listens for the current cell.
+        AddHandler lf.CellChangeForm, Sub(s, e) Assert.NotNull(lf.DoubleBufferDGV1.CurrentCell)
+        lf.NumData = New NumEstimate()(,) {ClueBlock(PuzzleCols), ClueBlock(PuzzleRows)}
+        Assert.Equal("5", lf.DoubleBufferDGV1.Item(6, 0).Value)
         lf.Dispose()
     End Sub
 

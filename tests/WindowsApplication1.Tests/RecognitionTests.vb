@@ -71,8 +71,11 @@ Public Class RecognitionTests
             IO.File.Copy(IO.Path.Combine(RecDir, name), IO.Path.Combine(dir, name))
         Next
         Dim t As New BoundaryFileTool
-        t.recDir = dir
+        t.recDir = IO.Path.Combine(dir, "missing")
         t.Show()
+        t.Button4.PerformClick()
+        Assert.Equal("ファイルがありません", t.TextBox1.Text)
+        t.recDir = dir
         Assert.Equal("Boundary_1_00.bnd (1/3)", t.TextBox1.Text)
         t.Button3.PerformClick()
         Assert.Equal("Boundary_8_00.bnd (3/3)", t.TextBox1.Text)
