@@ -1389,50 +1389,50 @@ Public Class NumPosEstimationBGW
         ' Debug image of both edges of all six lines, drawn with value 2; the matrix is indexed
         ' (row, column). Turning any flag on creates the debug folder, which the saves under every
         ' flag need.
-        Dim mātorikkusu As Byte(,) = BMPLib.BMP8bppIndexedtoMatrix_KnownPalette(bmp)
+        Dim mtx As Byte(,) = BMPLib.BMP8bppIndexedtoMatrix_KnownPalette(bmp)
         Dim i As Integer
 
         For i = Linepos(1, 0) To Linepos(5, 0)
-            mātorikkusu(i, Linepos(0, 0)) = 2
+            mtx(i, Linepos(0, 0)) = 2
         Next
         For i = Linepos(0, 0) To Linepos(2, 0)
-            mātorikkusu(Linepos(1, 0), i) = 2
+            mtx(Linepos(1, 0), i) = 2
         Next
         For i = Linepos(1, 0) To Linepos(3, 0)
-            mātorikkusu(i, Linepos(2, 0)) = 2
+            mtx(i, Linepos(2, 0)) = 2
         Next
         For i = Linepos(4, 0) To Linepos(2, 0)
-            mātorikkusu(Linepos(3, 0), i) = 2
+            mtx(Linepos(3, 0), i) = 2
         Next
         For i = Linepos(5, 0) To Linepos(3, 0)
-            mātorikkusu(i, Linepos(4, 0)) = 2
+            mtx(i, Linepos(4, 0)) = 2
         Next
         For i = Linepos(4, 0) To Linepos(0, 0)
-            mātorikkusu(Linepos(5, 0), i) = 2
+            mtx(Linepos(5, 0), i) = 2
         Next
 
         For i = Linepos(1, 1) To Linepos(5, 1)
-            mātorikkusu(i, Linepos(0, 1)) = 2
+            mtx(i, Linepos(0, 1)) = 2
         Next
         For i = Linepos(0, 1) To Linepos(2, 1)
-            mātorikkusu(Linepos(1, 1), i) = 2
+            mtx(Linepos(1, 1), i) = 2
         Next
         For i = Linepos(1, 1) To Linepos(3, 1)
-            mātorikkusu(i, Linepos(2, 1)) = 2
+            mtx(i, Linepos(2, 1)) = 2
         Next
         For i = Linepos(4, 1) To Linepos(2, 1)
-            mātorikkusu(Linepos(3, 1), i) = 2
+            mtx(Linepos(3, 1), i) = 2
         Next
         For i = Linepos(5, 1) To Linepos(3, 1)
-            mātorikkusu(i, Linepos(4, 1)) = 2
+            mtx(i, Linepos(4, 1)) = 2
         Next
         For i = Linepos(4, 1) To Linepos(0, 1)
-            mātorikkusu(Linepos(5, 1), i) = 2
+            mtx(Linepos(5, 1), i) = 2
         Next
 
-        Dim hoge As Bitmap = BMPLib.MatrixtoBMP8bppIndexed(mātorikkusu, bmp.HorizontalResolution, bmp.VerticalResolution)
+        Dim newBmp As Bitmap = BMPLib.MatrixtoBMP8bppIndexed(mtx, bmp.HorizontalResolution, bmp.VerticalResolution)
         System.IO.Directory.CreateDirectory(debugFolder)
-        hoge.Save(debugFolder & "ロジック領域_" & _DebugNumber.ToString("000") & ".bmp", System.Drawing.Imaging.ImageFormat.Bmp)
+        newBmp.Save(debugFolder & "ロジック領域_" & _DebugNumber.ToString("000") & ".bmp", System.Drawing.Imaging.ImageFormat.Bmp)
     End Sub
 
     Private Sub Button1_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Button1.Click
