@@ -46,14 +46,14 @@ Public Class NumPosEstimationBGW
         'ここはInvokeRequiredの必要なし
         BackgroundWorker1.ReportProgress(0)
 
-        Dim LineDirection As Integer
+        Dim Num_Tate As Integer
         Dim LineThickness As Double
-        Dim NumW As Integer
-        Dim Yobun As Double
-        Dim LineDirection_L As Integer
+        Dim Num_Yoko As Integer
+        Dim NumW As Double
+        Dim Num_Tate_L As Integer
         Dim LineThickness_L As Double
-        Dim NumW_L As Integer
-        Dim Yobun_L As Double
+        Dim Num_Yoko_L As Integer
+        Dim NumW_L As Double
 
         ' Unpacked in the order Process packs them; the assignments rely on implicit conversion
         ' from Object.
@@ -101,16 +101,16 @@ Public Class NumPosEstimationBGW
         End If
 
         'ロジックパラメータ計算
-        LogicParam_TOP(numBins_TOP, LineDirection, NumW, LineThickness, Yobun)
-        Debug.Print("縦:" & LineDirection.ToString & "  横:" & NumW.ToString & "  線:" & LineThickness.ToString & "  数:" & Yobun.ToString)
+        LogicParam_TOP(numBins_TOP, Num_Tate, Num_Yoko, LineThickness, NumW)
+        Debug.Print("縦:" & Num_Tate.ToString & "  横:" & Num_Yoko.ToString & "  線:" & LineThickness.ToString & "  数:" & NumW.ToString)
 
-        If LineThickness > Yobun Then
+        If LineThickness > NumW Then
             _errorCode = ErrorCode.LineWidthError_Top
             Exit Sub
         End If
         ' The column count must be a multiple of 5. With a single cell LineThickness is 0/0 = NaN,
-        ' which passes the test above because NaN > Yobun is false; 1 Mod 5 stops it here.
-        If NumW Mod 5 <> 0 Then
+        ' which passes the test above because NaN > NumW is false; 1 Mod 5 stops it here.
+        If Num_Yoko Mod 5 <> 0 Then
             _errorCode = ErrorCode.NumCountError_Top
             Exit Sub
         End If
@@ -122,7 +122,7 @@ Public Class NumPosEstimationBGW
         End If
 
         '数字領域推定
-        Dim NumReg_TOP As Rectangle(,) = NumPosEstimate_TOP(bmp, numBins_TOP, LinePos, CInt(LineThickness), CInt(Yobun))
+        Dim NumReg_TOP As Rectangle(,) = NumPosEstimate_TOP(bmp, numBins_TOP, LinePos, CInt(LineThickness), CInt(NumW))
         ' Nothing means a check inside failed with _errorCode already set. Leaving without
         ' e.Result reports it.
         If IsNothing(NumReg_TOP) Then Exit Sub
@@ -157,13 +157,13 @@ Public Class NumPosEstimationBGW
         End If
 
         'ロジックパラメータ計算
-        LogicParam_LEFT(numBins_LEFT, LineDirection_L, NumW_L, LineThickness_L, Yobun_L)
-        Debug.Print("縦:" & LineDirection_L.ToString & "  横:" & NumW_L.ToString & "  線:" & LineThickness_L.ToString & "  数:" & Yobun_L.ToString)
-        If LineThickness_L > Yobun_L Then
+        LogicParam_LEFT(numBins_LEFT, Num_Tate_L, Num_Yoko_L, LineThickness_L, NumW_L)
+        Debug.Print("縦:" & Num_Tate_L.ToString & "  横:" & Num_Yoko_L.ToString & "  線:" & LineThickness_L.ToString & "  数:" & NumW_L.ToString)
+        If LineThickness_L > NumW_L Then
             _errorCode = ErrorCode.LineWidthError_Left
             Exit Sub
         End If
-        If LineDirection_L Mod 5 <> 0 Then
+        If Num_Tate_L Mod 5 <> 0 Then
             _errorCode = ErrorCode.NumCountError_Left
             Exit Sub
         End If
@@ -175,7 +175,7 @@ Public Class NumPosEstimationBGW
         End If
 
         '数字領域推定
-        Dim NumReg_LEFT As Rectangle(,) = NumPosEstimate_LEFT(bmp, numBins_LEFT, LinePos, CInt(LineThickness_L), CInt(Yobun_L))
+        Dim NumReg_LEFT As Rectangle(,) = NumPosEstimate_LEFT(bmp, numBins_LEFT, LinePos, CInt(LineThickness_L), CInt(NumW_L))
         bmp.Dispose()
         If IsNothing(NumReg_LEFT) Then Exit Sub
 
