@@ -34,20 +34,20 @@ Public Class LogicForm
     Public Event NumEstInfoShow As EventHandler
 
     ''' <summary>
-    ''' i picks the threshold: 0 gives 0.5, 1 gives 0.25, 2 gives 0.0 and 3 gives -1. Any other
-    ''' value leaves th at its default of 0.0.
+    ''' i picks the threshold: 0 gives ReliabilityLow, 1 ReliabilityMid, 2 ReliabilityHigh and 3
+    ''' UserDefineCell. Any other value leaves th at its default of 0.0.
     ''' </summary>
     Public Sub NextCellView(ByRef i As Integer)
         Dim th As Double
 
         If i = 0 Then
-            th = 0.5
+            th = NumEstimationLib.ReliabilityLow
         ElseIf i = 1 Then
-            th = 0.25
+            th = NumEstimationLib.ReliabilityMid
         ElseIf i = 2 Then
-            th = 0.0
+            th = NumEstimationLib.ReliabilityHigh
         ElseIf i = 3 Then
-            th = -1
+            th = NumEstimationLib.UserDefineCell
         End If
 
         Dim n As Point = GetNextCell(th)
@@ -60,13 +60,13 @@ Public Class LogicForm
         Dim th As Double
 
         If i = 0 Then
-            th = 0.5
+            th = NumEstimationLib.ReliabilityLow
         ElseIf i = 1 Then
-            th = 0.25
+            th = NumEstimationLib.ReliabilityMid
         ElseIf i = 2 Then
-            th = 0.0
+            th = NumEstimationLib.ReliabilityHigh
         ElseIf i = 3 Then
-            th = -1
+            th = NumEstimationLib.UserDefineCell
         End If
 
         Dim n As Point = GetBeforeCell(th)
@@ -310,21 +310,21 @@ Public Class LogicForm
 
             '数字の推定信頼性を表示
             If (判定の信頼度ToolStripMenuItem.Checked = True) AndAlso (e.ColumnIndex >= _NumData(1).GetLength(1)) AndAlso (e.RowIndex < _NumData(0).GetLength(1)) Then
-                If _NumData(0)(e.ColumnIndex - _NumData(1).GetLength(1), e.RowIndex).Est >= 0.5 Then
+                If _NumData(0)(e.ColumnIndex - _NumData(1).GetLength(1), e.RowIndex).Est >= NumEstimationLib.ReliabilityLow Then
                     e.Graphics.FillRectangle(Brushes.Red, e.CellBounds)
-                ElseIf _NumData(0)(e.ColumnIndex - _NumData(1).GetLength(1), e.RowIndex).Est >= 0.25 Then
+                ElseIf _NumData(0)(e.ColumnIndex - _NumData(1).GetLength(1), e.RowIndex).Est >= NumEstimationLib.ReliabilityMid Then
                     e.Graphics.FillRectangle(Brushes.Yellow, e.CellBounds)
-                ElseIf _NumData(0)(e.ColumnIndex - _NumData(1).GetLength(1), e.RowIndex).Est = -1 Then
+                ElseIf _NumData(0)(e.ColumnIndex - _NumData(1).GetLength(1), e.RowIndex).Est = NumEstimationLib.UserDefineCell Then
                     e.Graphics.FillRectangle(Brushes.SkyBlue, e.CellBounds)
                 End If
             End If
 
             If (判定の信頼度ToolStripMenuItem.Checked = True) AndAlso (e.ColumnIndex < _NumData(1).GetLength(1)) AndAlso (e.RowIndex >= _NumData(0).GetLength(1)) Then
-                If _NumData(1)(e.RowIndex - _NumData(0).GetLength(1), e.ColumnIndex).Est >= 0.5 Then
+                If _NumData(1)(e.RowIndex - _NumData(0).GetLength(1), e.ColumnIndex).Est >= NumEstimationLib.ReliabilityLow Then
                     e.Graphics.FillRectangle(Brushes.Red, e.CellBounds)
-                ElseIf _NumData(1)(e.RowIndex - _NumData(0).GetLength(1), e.ColumnIndex).Est >= 0.25 Then
+                ElseIf _NumData(1)(e.RowIndex - _NumData(0).GetLength(1), e.ColumnIndex).Est >= NumEstimationLib.ReliabilityMid Then
                     e.Graphics.FillRectangle(Brushes.Yellow, e.CellBounds)
-                ElseIf _NumData(1)(e.RowIndex - _NumData(0).GetLength(1), e.ColumnIndex).Est = -1 Then
+                ElseIf _NumData(1)(e.RowIndex - _NumData(0).GetLength(1), e.ColumnIndex).Est = NumEstimationLib.UserDefineCell Then
                     e.Graphics.FillRectangle(Brushes.SkyBlue, e.CellBounds)
                 End If
             End If
@@ -482,17 +482,17 @@ Public Class LogicForm
 
             '上の数字が変更された時の処理
             If e.ColumnIndex >= _NumData(1).GetLength(1) AndAlso e.RowIndex < _NumData(0).GetLength(1) Then
-                ' A hand edit sets Est to -1. The cell is then painted sky blue, its tooltip shows
-                ' "--", and the next/previous search finds it only with threshold -1.
+                ' A hand edit sets Est to UserDefineCell. The cell is then painted sky blue, its
+                ' tooltip shows "--", and the next/previous search finds it only with that threshold.
                 _NumData(0)(e.ColumnIndex - _NumData(1).GetLength(1), e.RowIndex).Num = i
-                _NumData(0)(e.ColumnIndex - _NumData(1).GetLength(1), e.RowIndex).Est = -1
+                _NumData(0)(e.ColumnIndex - _NumData(1).GetLength(1), e.RowIndex).Est = NumEstimationLib.UserDefineCell
                 Me.DoubleBufferDGV1.Item(e.ColumnIndex, e.RowIndex).ToolTipText = "--"
             End If
 
             '左の数字が変更された時の処理
             If e.ColumnIndex < _NumData(1).GetLength(1) AndAlso e.RowIndex >= _NumData(0).GetLength(1) Then
                 _NumData(1)(e.RowIndex - _NumData(0).GetLength(1), e.ColumnIndex).Num = i
-                _NumData(1)(e.RowIndex - _NumData(0).GetLength(1), e.ColumnIndex).Est = -1
+                _NumData(1)(e.RowIndex - _NumData(0).GetLength(1), e.ColumnIndex).Est = NumEstimationLib.UserDefineCell
                 Me.DoubleBufferDGV1.Item(e.ColumnIndex, e.RowIndex).ToolTipText = "--"
             End If
         End If
