@@ -187,7 +187,7 @@ Public Class NumBoxControl
         ' Call the system characteristic function. LParam holds the cursor in screen
         ' coordinates, and WM_RBUTTONDOWN takes client ones.
         Dim p As Point = Me.PointToClient(New Point(m.LParam.ToInt32))
-        SendMessage(Me.Handle, WM_RBUTTONDOWN, 2, (p.Y << 16) Or (p.X And &HFFFF))
+        SendMessage(Me.Handle, WM_RBUTTONDOWN, HTCAPTION, (p.Y << 16) Or (p.X And &HFFFF))
     End Sub
 
     Private Sub Main_OnNCLButtonDown(ByRef m As Message)
