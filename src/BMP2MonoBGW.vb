@@ -257,7 +257,7 @@ Public Class BMP2MonoBGW
             For i = 0 To w - 1
                 idx = stride * j + i
                 ' The source byte is a palette index, so the gray table built above translates it.
-                m(j, i) = gs(CInt(src(idx)))
+                m(j, i) = gs(src(idx))
             Next
             BackgroundWorker1.ReportProgress(((j + 1) / h) * 25)
         Next

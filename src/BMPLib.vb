@@ -569,7 +569,7 @@ Module BMPLib
             ' nx is the whole-pixel part of Sourceheight · sin(n), used as an offset in the
             ' mapping. For 100 rows at 30°, sx = 12800 and nx = 50.
             Dim sx As Integer = CInt(src.GetLength(0) * Math.Sin(n * Math.PI / 180.0#) * 256)
-            Dim nx As Integer = CInt(sx >> 8)
+            Dim nx As Integer = sx >> 8
 
             For x = 0 To dstwidth - 1
                 For y = 0 To dstheight - 1
@@ -585,14 +585,14 @@ Module BMPLib
                     Else
                         ' Cells that fall outside the source get &HFF, which is white in the grey
                         ' ramp that MatrixGStoBMP8bppIndexed builds.
-                        dstmat(x, y) = CByte(&HFF)
+                        dstmat(x, y) = &HFF
                     End If
                 Next
             Next
         End If
         If n < 0 Then
             Dim sx As Integer = CInt(src.GetLength(1) * Math.Sin(nDegree * Math.PI / 180.0#) * 256)
-            Dim nx As Integer = CInt(sx >> 8)
+            Dim nx As Integer = sx >> 8
 
             For x = 0 To dstwidth - 1
                 For y = 0 To dstheight - 1
@@ -602,7 +602,7 @@ Module BMPLib
                        srcy >= 0 And srcy < Sourceheight Then
                         dstmat(x, y) = src(srcy, srcx)
                     Else
-                        dstmat(x, y) = CByte(&HFF)
+                        dstmat(x, y) = &HFF
                     End If
                 Next
             Next
@@ -634,7 +634,7 @@ Module BMPLib
 
         If n > 0 Then
             Dim sx As Integer = CInt(src.GetLength(0) * Math.Sin(n * Math.PI / 180.0#) * 256)
-            Dim nx As Integer = CInt(sx >> 8)
+            Dim nx As Integer = sx >> 8
 
             For x = 0 To dstwidth - 1
                 For y = 0 To dstheight - 1
@@ -646,14 +646,14 @@ Module BMPLib
                     Else
                         ' &HFFFFFF unpacks to 255 in all three channels, so the fill is white
                         ' whatever the channel order.
-                        dstmat(x, y) = CUInt(&HFFFFFF)
+                        dstmat(x, y) = &HFFFFFF
                     End If
                 Next
             Next
         End If
         If n < 0 Then
             Dim sx As Integer = CInt(src.GetLength(1) * Math.Sin(nDegree * Math.PI / 180.0#) * 256)
-            Dim nx As Integer = CInt(sx >> 8)
+            Dim nx As Integer = sx >> 8
 
             For x = 0 To dstwidth - 1
                 For y = 0 To dstheight - 1
@@ -663,7 +663,7 @@ Module BMPLib
                        srcy >= 0 And srcy < Sourceheight Then
                         dstmat(x, y) = src(srcy, srcx)
                     Else
-                        dstmat(x, y) = CUInt(&HFFFFFF)
+                        dstmat(x, y) = &HFFFFFF
                     End If
                 Next
             Next
@@ -757,7 +757,7 @@ Module BMPLib
 
         If n > 0 Then
             Dim sx As Integer = CInt(src.GetLength(0) * Math.Sin(n * Math.PI / 180.0#) * 256)
-            Dim nx As Integer = CInt(sx >> 8)
+            Dim nx As Integer = sx >> 8
 
             For x = 0 To dstwidth - 1
                 For y = 0 To dstheight - 1
@@ -769,14 +769,14 @@ Module BMPLib
                     Else
                         ' Outside cells get 0, which MatrixtoBMP8bppIndexed paints white and which
                         ' Clip counts as background.
-                        dstmat(x, y) = CByte(&H0)
+                        dstmat(x, y) = &H0
                     End If
                 Next
             Next
         End If
         If n < 0 Then
             Dim sx As Integer = CInt(src.GetLength(1) * Math.Sin(nDegree * Math.PI / 180.0#) * 256)
-            Dim nx As Integer = CInt(sx >> 8)
+            Dim nx As Integer = sx >> 8
 
             For x = 0 To dstwidth - 1
                 For y = 0 To dstheight - 1
@@ -786,7 +786,7 @@ Module BMPLib
                        srcy >= 0 And srcy < Sourceheight Then
                         dstmat(x, y) = src(srcy, srcx)
                     Else
-                        dstmat(x, y) = CByte(&H0)
+                        dstmat(x, y) = &H0
                     End If
                 Next
             Next
@@ -910,10 +910,10 @@ Module BMPLib
                 dx = CInt(y * Math.Tan(nDegree * Math.PI / 180.0#))
                 For x = 0 To dx - 1                         ' 追加
                     ' This is the same white fill as in ParallelogramGS, in packed 24bpp form.
-                    dstmat(y, x) = CUInt(&HFFFFFF)
+                    dstmat(y, x) = &HFFFFFF
                 Next
                 For x = Sourcewidth + dx To dstwidth - 1     ' 追加
-                    dstmat(y, x) = CUInt(&HFFFFFF)
+                    dstmat(y, x) = &HFFFFFF
                 Next
                 For x = 0 To Sourcewidth - 1
                     xp = x + dx
@@ -925,10 +925,10 @@ Module BMPLib
             For y = 0 To Sourceheight - 1
                 dx = CInt((Sourceheight - y - 1) * Math.Tan(nDegree * Math.PI / 180.0#))
                 For x = 0 To dx - 1                         ' 追加 
-                    dstmat(y, x) = CUInt(&HFFFFFF)
+                    dstmat(y, x) = &HFFFFFF
                 Next
                 For x = Sourcewidth + dx To dstwidth - 1     ' 追加
-                    dstmat(y, x) = CUInt(&HFFFFFF)
+                    dstmat(y, x) = &HFFFFFF
                 Next
                 For x = 0 To Sourcewidth - 1
                     xp = x + dx

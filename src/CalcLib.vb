@@ -13,12 +13,12 @@ Module CalcLib
         If way = 1 Then
             ReDim dst(src.GetLength(1) - 1)
             For i = 0 To src.GetLength(1) - 1
-                dst(i) = CType(src(index, i), Integer)
+                dst(i) = src(index, i)
             Next
         Else
             ReDim dst(src.GetLength(0) - 1)
             For i = 0 To src.GetLength(0) - 1
-                dst(i) = CType(src(i, index), Integer)
+                dst(i) = src(i, index)
             Next
         End If
         Return dst
@@ -79,7 +79,7 @@ Module CalcLib
         Dim i As Integer
         Dim cnt As Double = 0
         For i = 0 To array.Length - 1
-            cnt = cnt + CType(array(i), Double)
+            cnt = cnt + array(i)
         Next
         ' An empty array gives 0 / 0 in Double, which is NaN.
         Return cnt / array.Length
@@ -88,7 +88,7 @@ Module CalcLib
         Dim i As Integer
         Dim cnt As Double = 0
         For i = 0 To array.Length - 1
-            cnt = cnt + CType(array(i), Double)
+            cnt = cnt + array(i)
         Next
         Return cnt / array.Length
     End Function
@@ -148,7 +148,7 @@ Module CalcLib
             For i = 0 To b2 - 1
                 ret(i) = 0
                 For j = 0 To b1 - 1
-                    ret(i) = ret(i) + CType(matrix(j, i), Integer)
+                    ret(i) = ret(i) + matrix(j, i)
                 Next
             Next
         Else
@@ -156,7 +156,7 @@ Module CalcLib
             For i = 0 To b1 - 1
                 ret(i) = 0
                 For j = 0 To b2 - 1
-                    ret(i) = ret(i) + CType(matrix(i, j), Integer)
+                    ret(i) = ret(i) + matrix(i, j)
                 Next
             Next
         End If

@@ -404,9 +404,9 @@ Public Class LogicFitBoxControl
                     ' The divider is stored as an offset from the box's top-left captured at the
                     ' press. Example: BoxWindowRECT.Top 200 and a final line at 245 give
                     ' _NumRegSize.Y 45.
-                    _NumRegSize.Y = (CInt(rcDummy.Top) - CInt(BoxWindowRECT.Top))
+                    _NumRegSize.Y = (rcDummy.Top - BoxWindowRECT.Top)
                 Else
-                    _NumRegSize.X = (CInt(rcDummy.Left) - CInt(BoxWindowRECT.Left))
+                    _NumRegSize.X = (rcDummy.Left - BoxWindowRECT.Left)
                 End If
                 Me.Invalidate()
 
@@ -429,11 +429,11 @@ Public Class LogicFitBoxControl
         If (nHitTest = HTLEFT) Then
             ' Offset from the cursor to the divider's screen position. Example: Left 100,
             ' _NumRegSize.X 40 and cursor X 142 give -2, so the line stays on the divider at 140.
-            s_ptHotSpot.X = CInt(lprcWindow.Left) + _NumRegSize.X - CInt(dwMessagePos.X)
+            s_ptHotSpot.X = lprcWindow.Left + _NumRegSize.X - dwMessagePos.X
             s_ptHotSpot.Y = 0
         Else
             s_ptHotSpot.X = 0
-            s_ptHotSpot.Y = CInt(lprcWindow.Top) + _NumRegSize.Y - CInt(dwMessagePos.Y)
+            s_ptHotSpot.Y = lprcWindow.Top + _NumRegSize.Y - dwMessagePos.Y
         End If
     End Sub
 
@@ -460,9 +460,9 @@ Public Class LogicFitBoxControl
                 ' to the parent-relative Location and Size captured at the same time. Example:
                 ' BoxWindowRECT.Left 300, rcDummy.Left 310 and BoxLocation.X 20 give Location.X
                 ' 30. A span of 310..500 against 300..500 makes Size 10 px narrower.
-                Me.Location = New Point(Me.BoxLocation.X + CInt(rcDummy.Left) - CInt(BoxWindowRECT.Left), Me.BoxLocation.Y + CInt(rcDummy.Top) - CInt(BoxWindowRECT.Top))
-                Me.Size = New Size(Me.BoxSize.X + (CInt(rcDummy.Right) - CInt(rcDummy.Left)) - (CInt(BoxWindowRECT.Right) - CInt(BoxWindowRECT.Left)), _
-                                    Me.BoxSize.Y + (CInt(rcDummy.Bottom) - CInt(rcDummy.Top)) - (CInt(BoxWindowRECT.Bottom) - CInt(BoxWindowRECT.Top)))
+                Me.Location = New Point(Me.BoxLocation.X + rcDummy.Left - BoxWindowRECT.Left, Me.BoxLocation.Y + rcDummy.Top - BoxWindowRECT.Top)
+                Me.Size = New Size(Me.BoxSize.X + (rcDummy.Right - rcDummy.Left) - (BoxWindowRECT.Right - BoxWindowRECT.Left), _
+                                    Me.BoxSize.Y + (rcDummy.Bottom - rcDummy.Top) - (BoxWindowRECT.Bottom - BoxWindowRECT.Top))
                 Me.Visible = True
 
                 ' Setting the float copies also reassigns Location and Size from them, which keeps
@@ -489,24 +489,24 @@ Public Class LogicFitBoxControl
                 ' instead of jumping to the cursor. Example: Left 100 and cursor X 104 give -4,
                 ' and with the cursor at 150 the edge is drawn at 146. An axis that does not move
                 ' gets 0.
-                s_ptHotSpot.X = (CInt(lprcWindow.Left) - CInt(dwMessagePos.X))
+                s_ptHotSpot.X = (lprcWindow.Left - dwMessagePos.X)
                 '----------
             Case HTBOTTOM, HTTOP
                 s_ptHotSpot.X = 0
                 '----------
             Case HTRIGHT, HTTOPRIGHT, HTBOTTOMRIGHT
-                s_ptHotSpot.X = (CInt(lprcWindow.Right) - CInt(dwMessagePos.X))
+                s_ptHotSpot.X = (lprcWindow.Right - dwMessagePos.X)
         End Select
 
         Select Case (nHitTest)
             Case HTCAPTION, HTTOP, HTTOPLEFT, HTTOPRIGHT
-                s_ptHotSpot.Y = (CInt(lprcWindow.Top) - CInt(dwMessagePos.Y))
+                s_ptHotSpot.Y = (lprcWindow.Top - dwMessagePos.Y)
                 '----------
             Case HTLEFT, HTRIGHT
                 s_ptHotSpot.Y = 0
                 '----------
             Case HTBOTTOM, HTBOTTOMLEFT, HTBOTTOMRIGHT
-                s_ptHotSpot.Y = (CInt(lprcWindow.Bottom) - CInt(dwMessagePos.Y))
+                s_ptHotSpot.Y = (lprcWindow.Bottom - dwMessagePos.Y)
         End Select
     End Sub
 

@@ -46,7 +46,7 @@ Public Class NumEstimationBGW
         ' Handlers receive Nothing on error or cancellation, so they must check e before reading
         ' e.Result.
         If e.Error IsNot Nothing Then
-            MessageBox.Show(e.Error.Message & "  コード:NE_BGW1_RWC", My.Application.Info.ProductName.ToString, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(e.Error.Message & "  コード:NE_BGW1_RWC", My.Application.Info.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             RaiseEvent EstimationFinish(sender, Nothing)
         ElseIf e.Cancelled Then
             RaiseEvent EstimationFinish(sender, Nothing)
@@ -64,7 +64,7 @@ Public Class NumEstimationBGW
         _desc_model = ModelDescLoad(_recDir, numDescriptor)
         ' With no sample files the run still completes normally, so handlers get a non-Nothing e
         ' whose Result is Nothing.
-        If IsNothing(_desc_model) Then MessageBox.Show("数字を認識するための学習ファイルが存在しません。", My.Application.Info.ProductName.ToString, MessageBoxButtons.OK, MessageBoxIcon.Warning) : e.Result = Nothing : Exit Sub
+        If IsNothing(_desc_model) Then MessageBox.Show("数字を認識するための学習ファイルが存在しません。", My.Application.Info.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning) : e.Result = Nothing : Exit Sub
 
         Dim sumPix As Integer = pos(0).GetLength(0) * pos(0).GetLength(1) + pos(1).GetLength(0) * pos(1).GetLength(1)
         Dim num1, num2 As NumEstimate

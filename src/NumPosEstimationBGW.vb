@@ -908,7 +908,7 @@ Public Class NumPosEstimationBGW
         ' and 70−60+1 give LineW 11; the +1 counts both bordering cell pixels.
         LineW = 0
         NumW = 0
-        For i As Integer = 0 To CInt((Num_Yoko) - 1)
+        For i As Integer = 0 To Num_Yoko - 1
             NumW = NumW + bin(2 * i + 1) - bin(2 * i) + 1
         Next
 
@@ -930,7 +930,7 @@ Public Class NumPosEstimationBGW
         Num_Tate = CInt(bin.Length / 2)
         LineW = 0
         NumW = 0
-        For i As Integer = 0 To CInt((Num_Tate) - 1)
+        For i As Integer = 0 To Num_Tate - 1
             NumW = NumW + bin(2 * i + 1) - bin(2 * i) + 1
         Next
 

@@ -37,7 +37,7 @@ Public Class RotateEstimationBGW
         ' The message box is the only place the error text appears, because the handlers only
         ' receive Nothing.
         If Not (e.Error Is Nothing) Then
-            MessageBox.Show(e.Error.Message + "  コード:RE_BGW1_RWC", My.Application.Info.ProductName.ToString, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(e.Error.Message + "  コード:RE_BGW1_RWC", My.Application.Info.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             RaiseEvent EstimationFinish1(sender, Nothing)
             Exit Sub
         ElseIf (e.Cancelled) Then
@@ -49,7 +49,7 @@ Public Class RotateEstimationBGW
     End Sub
     Private Sub BackgroundWorker2_RunWorkerCompleted(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs) Handles BackgroundWorker2.RunWorkerCompleted
         If Not (e.Error Is Nothing) Then
-            MessageBox.Show(e.Error.Message + "  コード:RE_BGW2_RWC", My.Application.Info.ProductName.ToString, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            MessageBox.Show(e.Error.Message + "  コード:RE_BGW2_RWC", My.Application.Info.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Error)
             RaiseEvent EstimationFinish2(sender, Nothing)
         ElseIf (e.Cancelled) Then
             RaiseEvent EstimationFinish2(sender, Nothing)
