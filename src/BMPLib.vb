@@ -53,7 +53,7 @@ Module BMPLib
         ' call. Any value above zero marks that row or column as content.
         sumline = CalcLib.SumMatrix(tmpMat, 2)
 
-        Dim i, j As Integer
+        Dim i As Integer
         ' If no row or column has content, rect stays at 0,0 with zero size, and the padding step
         ' turns it into a box of at most 10 by 10 pixels at the top-left corner.
         For i = 0 To src.Height - 1

@@ -328,19 +328,15 @@ Public Class NumPosEstimationBGW
     Private Sub CheckNumReagion_Top(ByRef reg As Rectangle()())
         '各数字の位置、幅を揃える。平均から５ピクセルを超えて外れたものだけを平均値にする
         Dim master_x As Integer
-        Dim master_x2 As Integer
         Dim master_wid As Integer
         For i As Integer = 0 To reg.Length - 1
             master_x = 0
-            master_x2 = 0
             master_wid = 0
             For j As Integer = 0 To reg(i).Length - 1
                 master_x = master_x + reg(i)(j).X
-                master_x2 = master_x2 + reg(i)(j).Right
                 master_wid = master_wid + reg(i)(j).Width
             Next
             master_x = CInt(master_x / reg(i).Length)
-            master_x2 = CInt(master_x2 / reg(i).Length)
             master_wid = CInt(master_wid / reg(i).Length)
 
             For j As Integer = 0 To reg(i).Length - 1
@@ -469,20 +465,12 @@ Public Class NumPosEstimationBGW
     ''' </summary>
     Private Sub CheckNumReagion_Left(ByRef reg As Rectangle()())
         '各数字の幅を揃える。平均から５ピクセルを超えて外れたものだけを平均値にする
-        Dim master_x As Integer
-        Dim master_x2 As Integer
         Dim master_wid As Integer
         For i As Integer = 0 To reg(0).Length - 1
-            master_x = 0
-            master_x2 = 0
             master_wid = 0
             For j As Integer = 0 To reg.Length - 1
-                master_x = master_x + reg(j)(i).X
-                master_x2 = master_x2 + reg(j)(i).Right
                 master_wid = master_wid + reg(j)(i).Width
             Next
-            master_x = CInt(master_x / reg.Length)
-            master_x2 = CInt(master_x2 / reg.Length)
             master_wid = CInt(master_wid / reg.Length)
 
             For j As Integer = 0 To reg.Length - 1
@@ -672,14 +660,10 @@ Public Class NumPosEstimationBGW
         Dim clipped(1) As Integer
         Dim Sum_Dat() As Integer
         Dim LessNum() As Boolean
-        Dim cnt As Integer
-        Dim Cnt2 As Integer
         Dim hasResult As Boolean
         Dim data As Byte(,)
         Dim maxal() As Integer
         '##########################################################
-        cnt = 0
-        Cnt2 = 0
         hasResult = False
         data = BMPLib.BMP8bppIndexedtoMatrix_KnownPalette(bmp)
         Sum_Dat = CalcLib.SumMatrix(data, 1)
@@ -846,14 +830,10 @@ Public Class NumPosEstimationBGW
         Dim clipped(1) As Integer
         Dim Sum_Dat() As Integer
         Dim LessNum() As Boolean
-        Dim cnt As Integer
-        Dim Cnt2 As Integer
         Dim hasResult As Boolean
         Dim data As Byte(,)
         Dim maxal() As Integer
         '##########################################################
-        cnt = 0
-        Cnt2 = 0
         hasResult = False
         data = BMPLib.BMP8bppIndexedtoMatrix_KnownPalette(bmp)
         Sum_Dat = CalcLib.SumMatrix(data, 2)
@@ -1060,11 +1040,7 @@ Public Class NumPosEstimationBGW
         It_Data = CalcLib.SumMatrix(spText)
         tmp_slot2 = NumSlot(It_Data)
 
-        Dim returnArray(tmp_slot2.Length - 1) As Integer
-        For i As Integer = 0 To tmp_slot2.Length - 1
-            returnArray(i) = tmp_slot2(i)
-        Next
-        Return returnArray
+        Return tmp_slot2
     End Function
     ''' <summary>
     ''' Same as NumBin_TOP with axes swapped; the offsets are from LinePos(5,0).
@@ -1110,11 +1086,7 @@ Public Class NumPosEstimationBGW
         It_Data = CalcLib.SumMatrix(spText, 2)
         tmp_slot2 = NumSlot(It_Data)
 
-        Dim returnArray(tmp_slot2.Length - 1) As Integer
-        For i As Integer = 0 To tmp_slot2.Length - 1
-            returnArray(i) = tmp_slot2(i)
-        Next
-        Return returnArray
+        Return tmp_slot2
     End Function
 
 
