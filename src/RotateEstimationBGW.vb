@@ -97,12 +97,12 @@ Public Class RotateEstimationBGW
 
         'estimation range
         'x coord. reading, right side
-        Dim x_35 As Integer = bmp.Size.Width * 0.9
+        Dim x_start As Integer = bmp.Size.Width * 0.9
         ' Start columns times lines compared per start gives the progress denominator. For a width
         ' of 3000, the starts run from 2700 down to 600 every 30 px, which is 70 starts. Each
         ' start compares about 3000/100 = 30 lines, so x_all = 2100.
-        Dim x_25 As Double = (x_35 - (bmp.Size.Width * 0.2)) / (3000 / 100)
-        x_all = x_25 * bmp.Size.Width / 100
+        Dim x_startCount As Double = (x_start - (bmp.Size.Width * 0.2)) / (3000 / 100)
+        x_all = x_startCount * bmp.Size.Width / 100
         x_processed = 0
 
         'result logging
@@ -226,9 +226,9 @@ Public Class RotateEstimationBGW
 
         'estimation range
         'y coord. estimation, upper side
-        Dim y_35 As Integer = bmp.Size.Height * 0.9
-        Dim y_25 As Double = (y_35 - (bmp.Size.Height * 0.2)) / (3000 / 100)
-        y_all = y_25 * bmp.Size.Height / 100
+        Dim y_start As Integer = bmp.Size.Height * 0.9
+        Dim y_startCount As Double = (y_start - (bmp.Size.Height * 0.2)) / (3000 / 100)
+        y_all = y_startCount * bmp.Size.Height / 100
         y_processed = 0
 
         'result logging
