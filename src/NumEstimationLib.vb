@@ -70,7 +70,6 @@ Partial Module NumEstimationLib
     Public Function ModelDescLoad(ByVal DirName As String, ByVal numDescriptor As Integer) As Descriptor()
         Dim filename() As String
         Dim ix As Integer
-        Dim renzoku As Integer
         Dim pareaL() As AreaRect
         Dim modelDesc() As Descriptor
         If System.IO.Directory.Exists(DirName) = False Then
@@ -88,7 +87,6 @@ Partial Module NumEstimationLib
             Using br As BinaryReader = New BinaryReader(File.OpenRead(filename(ix)))
                 With br
                     pareaL(0).name = .ReadInt32
-                    renzoku = 1
 
                     pareaL(0).numP = .ReadInt32
                     pareaL(0).type = 0
@@ -319,7 +317,6 @@ Partial Module NumEstimationLib
     Public Function AreaRectLoad(ByRef recDir As String) As AreaRect()
         Dim filename() As String
         Dim ix As Integer
-        Dim renzoku As Integer
         Dim area() As AreaRect
 
         If System.IO.Directory.Exists(recDir) = False Then
@@ -336,7 +333,6 @@ Partial Module NumEstimationLib
             Using br As BinaryReader = New BinaryReader(File.OpenRead(filename(ix)))
                 With br
                     area(ix).name = .ReadInt32
-                    renzoku = 1
 
                     area(ix).numP = .ReadInt32
                     area(ix).type = 0
