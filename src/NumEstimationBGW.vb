@@ -67,7 +67,6 @@ Public Class NumEstimationBGW
         If IsNothing(_desc_model) Then MessageBox.Show("数字を認識するための学習ファイルが存在しません。", My.Application.Info.ProductName, MessageBoxButtons.OK, MessageBoxIcon.Warning) : e.Result = Nothing : Exit Sub
 
         Dim sumPix As Integer = pos(0).GetLength(0) * pos(0).GetLength(1) + pos(1).GetLength(0) * pos(1).GetLength(1)
-        Dim num1, num2 As NumEstimate
 
         Dim rp0(pos(0).GetLength(0) - 1, pos(0).GetLength(1) - 1) As NumEstimate
         For ix = 0 To pos(0).GetLength(0) - 1
@@ -75,9 +74,7 @@ Public Class NumEstimationBGW
             For iy = 0 To pos(0).GetLength(1) - 1
                 ' Clone throws if a rectangle lies outside the bitmap, and the exception arrives
                 ' in e.Error.
-                num1 = NumEstimationDo(bmp.Clone(pos(0)(ix, iy), bmp.PixelFormat), _desc_model, numDescriptor)
-                rp0(ix, iy).Num = num1.Num
-                rp0(ix, iy).Est = num1.Est
+                rp0(ix, iy) = NumEstimationDo(bmp.Clone(pos(0)(ix, iy), bmp.PixelFormat), _desc_model, numDescriptor)
                 BackgroundWorker1.ReportProgress(Fix((ix * pos(0).GetLength(1) + iy) / (sumPix) * 100))
             Next
         Next
@@ -87,9 +84,7 @@ Public Class NumEstimationBGW
             If BackgroundWorker1.CancellationPending Then e.Cancel = True : Exit Sub
             For iy = 0 To pos(1).GetLength(1) - 1
 
-                num2 = NumEstimationDo(bmp.Clone(pos(1)(ix, iy), bmp.PixelFormat), _desc_model, numDescriptor)
-                rp1(ix, iy).Num = num2.Num
-                rp1(ix, iy).Est = num2.Est
+                rp1(ix, iy) = NumEstimationDo(bmp.Clone(pos(1)(ix, iy), bmp.PixelFormat), _desc_model, numDescriptor)
                 ' Cells are counted across both groups, before the current one. Example: 3x5 and
                 ' 4x5 groups give sumPix 35, and cell (1, 2) of the second group reports Fix((5 +
                 ' 2 + 15) / 35 * 100) = 62.
