@@ -339,6 +339,8 @@ Public Class BMP2MonoBGW
         Runtime.InteropServices.Marshal.Copy(bm.Scan0, src, 0, bm.Stride * bm.Height)
         bmp.UnlockBits(bm)
         stride = bm.Stride
+        ' In 32bppRgb the fourth byte is unused and often 0, so only 32bppArgb reads it as alpha.
+        Dim hasAlpha As Boolean = bmp.PixelFormat = Imaging.PixelFormat.Format32bppArgb
 
         'グレースケール化
         For j = 0 To h - 1
@@ -350,9 +352,8 @@ Public Class BMP2MonoBGW
                 a = src(idx + 3)
                 m(j, i) = CByte(r * 0.299 + g * 0.587 + b * 0.114)
                 ' A fully transparent pixel becomes 0 whatever its color, so any positive
-                ' threshold makes it black. Partial alpha is ignored. In 32bppRgb the fourth byte
-                ' is unused and often 0, so it is not read as alpha.
-                If a = 0 AndAlso bmp.PixelFormat = Imaging.PixelFormat.Format32bppArgb Then
+                ' threshold makes it black. Partial alpha is ignored.
+                If a = 0 AndAlso hasAlpha Then
                     m(j, i) = 0
                 End If
             Next
