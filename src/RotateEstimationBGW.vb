@@ -167,9 +167,6 @@ Public Class RotateEstimationBGW
                 ' The backward run continues the same chain. Its first estimate is compared with
                 ' the last forward one, and its agreements add to count.
                 rslm = count
-                ' A start within 200 px of the right edge has no forward estimate, so the
-                ' backward run begins the chain in slot 0 with nothing to compare its first one to.
-                If Math.Floor((bmp.Size.Width - x_temp) / 100) < 2 Then rslm = -1
                 For x_i = 0 To Math.Floor(x_temp / 100) - 1
                     conC = CalcLib.MatrixtoArray(array_, x_temp - (100 * (x_i + 1)), 2)
 
@@ -179,7 +176,6 @@ Public Class RotateEstimationBGW
                     ' Looking the other way reverses the sign of the shift, so the angle is
                     ' negated to match the forward estimates.
                     deg_temp(x_i + rslm + 1) = -Math.Atan2(vec(1), 100 * (x_i + 1)) * 180 / Math.PI
-                    If x_i + rslm < 0 Then Continue For
                     If (deg_temp(x_i - 1 + rslm + 1) - 0.3) < deg_temp(x_i + rslm + 1) And deg_temp(x_i + rslm + 1) < (deg_temp(x_i - 1 + rslm + 1) + 0.3) Then
                         count += 1
                         If count = 5 Then
@@ -282,7 +278,6 @@ Public Class RotateEstimationBGW
                 Exit For
             Else
                 rslm = count
-                If Math.Floor((bmp.Size.Height - y_temp - 1) / 100) < 1 Then rslm = -1
                 For y_i = 0 To Math.Floor(y_temp / 100) - 1
                     conC = CalcLib.MatrixtoArray(array_, y_temp - (100 * (y_i + 1)), 1)
 
@@ -290,7 +285,6 @@ Public Class RotateEstimationBGW
                     vec = CalcLib.Max(conv) : vec(1) = vec(1) - 30 * (y_i + 1)
 
                     deg_temp(y_i + rslm + 1) = -Math.Atan2(vec(1), 100 * (y_i + 1)) * 180 / Math.PI
-                    If y_i + rslm < 0 Then Continue For
                     If (deg_temp(y_i - 1 + rslm + 1) - 0.3) < deg_temp(y_i + rslm + 1) And deg_temp(y_i + rslm + 1) < (deg_temp(y_i - 1 + rslm + 1) + 0.3) Then
                         count += 1
                         If count = 5 Then

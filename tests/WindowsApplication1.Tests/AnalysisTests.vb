@@ -44,6 +44,28 @@ Public Class AnalysisTests
     End Sub
 
     <Fact>
+    Public Sub TiltCorrectionOfAPictureWithNoLinesSaysSoAndTurnsNothing()
+        Dim path As String = IO.Path.Combine(IO.Path.GetTempPath, "dot.png")
+        Using b As New Bitmap(800, 600, Imaging.PixelFormat.Format24bppRgb)
+            Using g As Graphics = Graphics.FromImage(b)
+                g.Clear(Color.White)
+                g.FillEllipse(Brushes.Black, 394, 294, 12, 12)
+            End Using
+            b.Save(path, Imaging.ImageFormat.Png)
+        End Using
+        Dim mw As MainWindow = NewMainWindow()
+        Dim f As ImageForm = OpenPicture(mw, path)
+        Dim shown As Bitmap = f.CurrentBMP
+        Messages.Clear()
+        f.AutoAngleAdjust_Click(Nothing, Nothing)
+        Pump(Function() Messages.Count > 0 OrElse f.ChangeTimes > 0)
+        Assert.Equal({"自動補正ができませんでした。手動で補正してください。"}, Messages)
+        Assert.Same(shown, f.CurrentBMP)
+        Assert.False(f.UndoToolStripMenuItemEnable)
+        mw.Dispose()
+    End Sub
+
+    <Fact>
     Public Sub AnalysisWithoutLearningFilesSaysSoAndOpensNothing()
         Dim mw As MainWindow = NewMainWindow()
         SetField(mw, "recDir", IO.Path.Combine(IO.Path.GetTempPath, "no-learning-files"))
