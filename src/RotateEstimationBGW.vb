@@ -165,7 +165,8 @@ Public Class RotateEstimationBGW
                 Exit For
             Else
                 ' The backward run continues the same chain. Its first estimate is compared with
-                ' the last forward one, and its agreements add to count.
+                ' slot rslm, the last forward one, and its agreements add to count. A start with no
+                ' forward estimate compares with whatever slot 0 holds, so a blank column breaks here.
                 rslm = count
                 For x_i = 0 To Math.Floor(x_temp / 100) - 1
                     conC = CalcLib.MatrixtoArray(array_, x_temp - (100 * (x_i + 1)), 2)
